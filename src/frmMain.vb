@@ -83,9 +83,9 @@ Public Class frmMain
         Try
             m_SavedToFile = String.Empty
 
-            Dim dt As JobInfo.JobFoldersDataTable
-            dt = JobInfo1.JobFolders
-            dt.Rows(dgJobFolders.CurrentRowIndex).Delete()
+            ' The grid's current row is taken from the grid's own view of the table, so the
+            ' selected folder goes also when the list is sorted.
+            CType(BindingContext(dgJobFolders.DataSource, dgJobFolders.DataMember).Current, DataRowView).Delete()
         Catch ex As Exception
             ErrorBackstop(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
         Finally
