@@ -128,6 +128,21 @@ Public Class JobTests
         End With
     End Sub
 
+    <Fact()> Public Sub OutputToBrowserRendersTheJobAsHtml()
+        Scan()
+        Dim strXml As String = CallPrivate("OutputToTempXML")
+        Dim strHtml As String = Path.ChangeExtension(strXml, "html")
+        Dim xslt As New Xsl.XslTransform
+        xslt.Load(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "JobInfoToHTMLWithFileDetail.xslt"))
+        xslt.Transform(strXml, strHtml)
+        Dim strPage As String = File.ReadAllText(strHtml)
+        File.Delete(strXml)
+        File.Delete(strHtml)
+        Assert.Contains("<h2>" & m_Root & "</h2>", strPage)
+        Assert.Contains("<td>gamma</td>", strPage)
+        Assert.Contains("<td>.txt File</td>", strPage)
+    End Sub
+
     <Fact()> Public Sub AboutOpensTheAboutWindow()
         m_Form.mnuHelpAbout.PerformClick()
         Dim f As frmAbout = Application.OpenForms.OfType(Of frmAbout)().Single()
