@@ -50,6 +50,7 @@ Partial Public Class frmMain
     Friend WithEvents mnuFile As System.Windows.Forms.MenuItem
     Friend WithEvents mnuFileExit As System.Windows.Forms.MenuItem
     Friend WithEvents mnuFileSave As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuFileSendtoDojo As System.Windows.Forms.MenuItem
     'Creates, lays out and joins the fields above.
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container
@@ -84,6 +85,7 @@ Partial Public Class frmMain
         Me.mnuFileOpen = New System.Windows.Forms.MenuItem
         Me.mnuFileSave = New System.Windows.Forms.MenuItem
         Me.mnuFileOutputToBrowser = New System.Windows.Forms.MenuItem
+        Me.mnuFileSendtoDojo = New System.Windows.Forms.MenuItem
         Me.mnuFileExit = New System.Windows.Forms.MenuItem
         Me.mnuHelp = New System.Windows.Forms.MenuItem
         Me.mnuHelpAbout = New System.Windows.Forms.MenuItem
@@ -213,7 +215,7 @@ Partial Public Class frmMain
         Me.mnuMain.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.mnuFile, Me.mnuHelp})
         Me.mnuFile.Index = 0
         Me.mnuFile.MenuItems.AddRange(New System.Windows.Forms.MenuItem() _
-                    {Me.mnuFileOpen, Me.mnuFileSave, Me.mnuFileOutputToBrowser, Me.mnuFileExit})
+                    {Me.mnuFileOpen, Me.mnuFileSave, Me.mnuFileOutputToBrowser, Me.mnuFileSendtoDojo, Me.mnuFileExit})
         Me.mnuFile.Text = "&File"
         Me.mnuFileOpen.Index = 0
         Me.mnuFileOpen.Text = "&Open"
@@ -223,7 +225,9 @@ Partial Public Class frmMain
         Me.mnuFileOutputToBrowser.Enabled = False
         Me.mnuFileOutputToBrowser.Index = 2
         Me.mnuFileOutputToBrowser.Text = "Output to &Browser"
-        Me.mnuFileExit.Index = 3
+        Me.mnuFileSendtoDojo.Index = 3
+        Me.mnuFileSendtoDojo.Text = "Send to &Dojo"
+        Me.mnuFileExit.Index = 4
         Me.mnuFileExit.Text = "E&xit"
         Me.mnuHelp.Index = 1
         Me.mnuHelp.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.mnuHelpAbout})

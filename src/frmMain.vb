@@ -244,7 +244,7 @@ Public Class frmMain
         End Try
     End Sub
 
-    Private Sub mnuFileSendtoDojo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuFileSendtoDojo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuFileSendtoDojo.Click
         Try
             ' output the results to a temp file, zip it and try to e-mail it to Dojo.  
             Dim strTempXML As String = Me.OutputToTempXML
@@ -350,7 +350,7 @@ Public Class frmMain
 
     Private Sub StatusBarHelp(ByVal sender As Object, ByVal e As System.EventArgs) _
                     Handles mnuFile.Select, mnuFileOpen.Select, _
-                            mnuFileSave.Select, mnuFileOutputToBrowser.Select, _
+                            mnuFileSave.Select, mnuFileOutputToBrowser.Select, mnuFileSendtoDojo.Select, _
                             mnuFileExit.Select, mnuHelp.Select, mnuHelpAbout.Select, _
                             dgJobFolders.Click, MyBase.Click, MyBase.MenuComplete
         Dim mi As MenuItem

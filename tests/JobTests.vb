@@ -143,6 +143,19 @@ Public Class JobTests
         Assert.Contains("<td>.txt File</td>", strPage)
     End Sub
 
+    <Fact()> Public Sub SendToDojoZipsTheJobsXml()
+        Scan()
+        Dim strXml As String = CallPrivate("OutputToTempXML")
+        Dim strZip As String = CallPrivate("ZipTempFile", strXml)
+        Using zf As New ICSharpCode.SharpZipLib.Zip.ZipFile(strZip), ms As New MemoryStream
+            Assert.Equal(1L, zf.Count)
+            zf.GetInputStream(zf(0)).CopyTo(ms)
+            Assert.Equal(File.ReadAllBytes(strXml), ms.ToArray())
+        End Using
+        File.Delete(strXml)
+        File.Delete(strZip)
+    End Sub
+
     <Fact()> Public Sub AboutOpensTheAboutWindow()
         m_Form.mnuHelpAbout.PerformClick()
         Dim f As frmAbout = Application.OpenForms.OfType(Of frmAbout)().Single()
@@ -153,6 +166,10 @@ Public Class JobTests
     <Fact()> Public Sub HighlightedMenuItemShowsItsHelp()
         m_Form.mnuFileOpen.PerformSelect()
         Assert.Equal("Open a previously saved job file.", m_Form.sb.Text)
+        ' A caption that StatusBarHelp doesn't know would give a message box.
+        Assert.Equal("Send to &Dojo", m_Form.mnuFileSendtoDojo.Text)
+        m_Form.mnuFileSendtoDojo.PerformSelect()
+        Assert.StartsWith("Output the results to a file", m_Form.sb.Text)
     End Sub
 
     <Fact()> Public Sub ExitClosesTheProgram()
