@@ -97,8 +97,11 @@ Public Class JobRoot
 
     <System.ComponentModel.Description("This is a description")> Public Sub Reset()
 
-        ' Only the flag is cleared. The totals keep their values, so a later Scan adds onto them.
+        ' The flag and the totals are cleared, so a later Scan counts the tree anew.
         m_booAlreadyScanned = False
+        m_NumSubFolders = 0
+        m_NumContainedFiles = 0
+        m_TotalBytes = 0
 
     End Sub
 
@@ -150,6 +153,7 @@ Public Class JobRoot
             rkFileExtension = rk.OpenSubKey(Extension)
             If Not rkFileExtension Is Nothing Then
                 sKeyName = rkFileExtension.GetValue(Nothing, String.Empty)
+                rkFileExtension.Close()
             End If
 
             If sKeyName = String.Empty OrElse rkFileExtension Is Nothing Then
@@ -158,6 +162,7 @@ Public Class JobRoot
                 rkFileTypeName = rk.OpenSubKey(sKeyName)
                 If Not rkFileTypeName Is Nothing Then
                     sTypeName = rkFileTypeName.GetValue(Nothing, String.Empty)
+                    rkFileTypeName.Close()
                 End If
 
                 If sTypeName = String.Empty Then
@@ -182,14 +187,16 @@ Public Class JobRoot
             m_sb.Text = "Scanning " & diStart.FullName
         End If
 
+        Dim adiSubFolders() As DirectoryInfo = {}
         Try
             With diStart
                 ' The counts are taken from a listing made before the per-file loop, so NumFiles
                 ' also counts files whose type or file row later failed.
                 m_NumContainedFiles = m_NumContainedFiles + _
                                       .GetFiles.Length
+                adiSubFolders = .GetDirectories
                 m_NumSubFolders = m_NumSubFolders + _
-                                  .GetDirectories.Length
+                                  adiSubFolders.Length
             End With
 
             Dim fi As FileInfo
@@ -217,8 +224,8 @@ Public Class JobRoot
             End If
             Exit Sub
         Catch ex As IOException
-            ' An I/O problem is recorded without leaving, so the walk still goes on to this
-            ' folder's subfolders below.
+            ' An I/O problem is recorded without leaving, so the walk still goes on to the
+            ' subfolders listed before it; if the folder itself can't be listed there are none.
             RecordProblem("Unanticipated general I/O problem (specifically: """ & _
                           ex.Message & """)", _
                           "For folder: """ & diStart.FullName & """")
@@ -231,7 +238,7 @@ Public Class JobRoot
         End Try
 
         Dim di As DirectoryInfo
-        For Each di In diStart.GetDirectories
+        For Each di In adiSubFolders
             RecurseFolders(di)
 
         Next di
@@ -247,8 +254,9 @@ Public Class JobRoot
             strFileType = fi.Extension
             With m_FileTypes
                 ' Quotes are doubled to escape them in a DataTable filter. A file with no
-                ' extension has Extension "", so all such files share one row.
-                afoundRows = .Select("Extension  = '" & strFileType.Replace("'", "''") & "'")
+                ' extension has Extension "", so all such files of this job folder share one row.
+                afoundRows = .Select("Extension  = '" & strFileType.Replace("'", "''") & "'" & _
+                                     " AND JobFolderID = " & m_ThisFolder("JobFolderID"))
 
             End With
             ' Each new extension gets a row with zero counts, linked to this job folder; the

@@ -14,6 +14,10 @@ Public Class JobTests
 
     Private m_Form As New frmMain
     Private m_Root As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+    ' A message box would wait forever under Xvfb: the timer, which ticks in its loop, closes it,
+    ' and Dispose then fails the test with its caption.
+    Private WithEvents m_Watch As New Timer With {.Interval = 100, .Enabled = True}
+    Private m_Boxes As String = String.Empty
 
     Public Sub New()
         Directory.CreateDirectory(Path.Combine(m_Root, "sub"))
@@ -24,8 +28,17 @@ Public Class JobTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        m_Watch.Dispose()
         m_Form.Dispose()
         Directory.Delete(m_Root, True)
+        Assert.Equal(String.Empty, m_Boxes)
+    End Sub
+
+    Private Sub m_Watch_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles m_Watch.Tick
+        For Each f As Form In Application.OpenForms.OfType(Of Form)().Where(Function(x) x.Modal).ToArray()
+            m_Boxes &= f.Text & " "
+            f.Close()
+        Next
     End Sub
 
     Private Function CallPrivate(ByVal Name As String, ByVal ParamArray Args() As Object) As Object
@@ -125,8 +138,37 @@ Public Class JobTests
             Assert.Equal(4, .ContainedFiles.Count)
             Assert.Equal(1, drSub.NumFiles)
             Assert.Equal(3, .JobFolders(0).NumFiles)
+            ' The sub folder's .gtx gets its own type row, though the first folder has one too.
+            Assert.Equal(1, drSub.GetChildRows("JobFolders_FileTypes").Length)
         End With
     End Sub
+
+    ' JobRoot as cmdStart sets it up: a scan after Reset counts the tree once, and a folder that
+    ' is gone when its scan begins is recorded as a problem and the scan finishes.
+    <Fact()> Public Sub JobRootRescansAfterResetAndRecordsAFolderThatWentAway()
+        Dim dr As JobInfo.JobFoldersRow = AddFolder(m_Root)
+        Dim jr As JobRoot = NewJobRoot(dr)
+        jr.Scan()
+        jr.Reset()
+        jr.Scan()
+        Assert.Equal(New Object() {15L, 3, 1}, New Object() {dr.TotalBytes, dr.NumFiles, dr.NumFolders})
+        dr = AddFolder(Path.Combine(m_Root, "sub"))
+        jr = NewJobRoot(dr)
+        Directory.Delete(dr.Path, True)
+        Assert.Equal("Finished.", jr.Scan())
+        Assert.True(dr.Scanned)
+        Assert.StartsWith("Unanticipated general I/O problem", m_Form.JobInfo1.Problems(0).Description)
+    End Sub
+
+    Private Function NewJobRoot(ByVal dr As JobInfo.JobFoldersRow) As JobRoot
+        NewJobRoot = New JobRoot(dr.Path)
+        With NewJobRoot
+            .JobFolder = dr
+            .ContainedFiles = m_Form.JobInfo1.ContainedFiles
+            .FileTypes = m_Form.JobInfo1.FileTypes
+            .ProblemsTo = m_Form.JobInfo1.Problems
+        End With
+    End Function
 
     <Fact()> Public Sub OutputToBrowserRendersTheJobAsHtml()
         Scan()
