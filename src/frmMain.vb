@@ -211,6 +211,7 @@ Public Class frmMain
         Try
             Dim xsltResults As New System.Xml.Xsl.XslTransform
             Dim strTempXML As String = Me.OutputToTempXML
+            If strTempXML Is Nothing Then Exit Sub
             ' The HTML name comes from the same temp name, e.g. tmp1A2.tmp gives tmp1A2.xml
             ' and then tmp1A2.html, both in the temp folder.
             Dim strTempHTML As String = Path.ChangeExtension(strTempXML, "html")
@@ -248,6 +249,7 @@ Public Class frmMain
         Try
             ' output the results to a temp file, zip it and try to e-mail it to Dojo.  
             Dim strTempXML As String = Me.OutputToTempXML
+            If strTempXML Is Nothing Then Exit Sub
             Dim strTempZip As String = Me.ZipTempFile(strTempXML)
 
             ' fall back to mailto: if the SMTP thing didn't work
@@ -256,9 +258,9 @@ Public Class frmMain
                 Dim s As String = "mailto:" & _
                             ConfigurationSettings.AppSettings("MailJobFilesTo") & _
                             "?Subject=File Indexer Job Output " & _
-                            "?cc=indexer.support@mail.example?" & _
+                            "&cc=indexer.support@mail.example&" & _
                             "Attach=" & strTempZip & _
-                            "?body=Please don't forget to attach the file: " & strTempZip
+                            "&body=Please don't forget to attach the file: " & strTempZip
                 Process.Start(s)
             End If
 
@@ -276,7 +278,8 @@ Public Class frmMain
 
             msg.To = ConfigurationSettings.AppSettings("MailJobFilesTo")
             msg.From = "File Indexer program (via the local SMTP service on " & _
-                                        Environment.MachineName & ")"
+                                        Environment.MachineName & ") <" & _
+                                        Environment.UserName & "@" & Environment.MachineName & ">"
             msg.Body = "This message was automatically sent from " & _
                        Environment.UserDomainName & "\" & _
                        Environment.UserName & "." & _
@@ -325,6 +328,7 @@ Public Class frmMain
 
                 ' Read into the uncompressed stream. 
                 fis.Read(code, 0, code.Length)
+                fis.Close()
 
                 ' Define the entry as the file being compressed.
                 .PutNextEntry(ze)

@@ -185,18 +185,56 @@ Public Class JobTests
         Assert.Contains("<td>.txt File</td>", strPage)
     End Sub
 
-    <Fact()> Public Sub SendToDojoZipsTheJobsXml()
+    ' The mail goes by SMTP to this machine, where a listener on port 25 takes it; the job's XML
+    ' and its zip stay in the temp folder.
+    <Fact()> Public Sub SendToDojoMailsTheJobsXmlZipped()
         Scan()
-        Dim strXml As String = CallPrivate("OutputToTempXML")
-        Dim strZip As String = CallPrivate("ZipTempFile", strXml)
-        Using zf As New ICSharpCode.SharpZipLib.Zip.ZipFile(strZip), ms As New MemoryStream
-            Assert.Equal(1L, zf.Count)
-            zf.GetInputStream(zf(0)).CopyTo(ms)
-            Assert.Equal(File.ReadAllBytes(strXml), ms.ToArray())
-        End Using
-        File.Delete(strXml)
-        File.Delete(strZip)
+        Dim tl As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 25)
+        tl.Start()
+        Try
+            Dim tMail = Threading.Tasks.Task.Run(Function() ReceiveMail(tl))
+            m_Form.mnuFileSendtoDojo.PerformClick()
+            Assert.True(tMail.Wait(5000), m_Boxes)
+            Assert.Equal("Thank you! ", m_Boxes)
+            m_Boxes = String.Empty
+            Dim strZip As String = Path.Combine(Path.GetTempPath(), _
+                Text.RegularExpressions.Regex.Match(tMail.Result, "filename=""(.+?)""").Groups(1).Value)
+            Dim strXml As String = Path.ChangeExtension(strZip, "xml")
+            Using zf As New ICSharpCode.SharpZipLib.Zip.ZipFile(strZip), ms As New MemoryStream
+                Assert.Equal(1L, zf.Count)
+                zf.GetInputStream(zf(0)).CopyTo(ms)
+                Assert.Equal(File.ReadAllBytes(strXml), ms.ToArray())
+            End Using
+            File.Delete(strXml)
+            File.Delete(strZip)
+        Finally
+            tl.Stop()
+        End Try
     End Sub
+
+    ' Answers one SMTP client and returns all that it sent.
+    Private Function ReceiveMail(ByVal tl As Net.Sockets.TcpListener) As String
+        Using tc As Net.Sockets.TcpClient = tl.AcceptTcpClient(), _
+              sr As New StreamReader(tc.GetStream()), sw As New StreamWriter(tc.GetStream())
+            sw.AutoFlush = True
+            sw.Write("220 ready" & vbCrLf)
+            Dim strMail As String = String.Empty, strLine As String, booData As Boolean = False
+            Do
+                strLine = sr.ReadLine()
+                If strLine Is Nothing Then Return strMail
+                strMail &= strLine & vbLf
+                If strLine = "DATA" Then
+                    booData = True
+                    sw.Write("354 go on" & vbCrLf)
+                ElseIf strLine = "QUIT" Then
+                    sw.Write("221 bye" & vbCrLf)
+                ElseIf Not booData OrElse strLine = "." Then
+                    booData = False
+                    sw.Write("250 ok" & vbCrLf)
+                End If
+            Loop
+        End Using
+    End Function
 
     <Fact()> Public Sub AboutOpensTheAboutWindow()
         m_Form.mnuHelpAbout.PerformClick()
