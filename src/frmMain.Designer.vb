@@ -28,14 +28,14 @@ Partial Public Class frmMain
     Friend WithEvents sb As System.Windows.Forms.StatusBar
     Friend WithEvents cmdAddFolder As System.Windows.Forms.Button
     Friend WithEvents SizeStyle As System.Windows.Forms.DataGridTextBoxColumn
-    Friend WithEvents ExtensionStyle_ As System.Windows.Forms.DataGridTextBoxColumn
+    Friend WithEvents ContainedFilesExtensionStyle As System.Windows.Forms.DataGridTextBoxColumn
     Friend WithEvents NameStyle As System.Windows.Forms.DataGridTextBoxColumn
     Friend WithEvents SubFolderStyle As System.Windows.Forms.DataGridTextBoxColumn
     Friend WithEvents ContainedFilesTableStyle As System.Windows.Forms.DataGridTableStyle
     Friend WithEvents TotalBytesStyle As System.Windows.Forms.DataGridTextBoxColumn
     Friend WithEvents NumFilesStyle As System.Windows.Forms.DataGridTextBoxColumn
     Friend WithEvents ExtensionStyle As System.Windows.Forms.DataGridTextBoxColumn
-    Friend WithEvents dgJobInfo_Scanned As System.Windows.Forms.DataGridBoolColumn
+    Friend WithEvents dgJobFolders_Scanned As System.Windows.Forms.DataGridBoolColumn
     Friend WithEvents pbDojoLogo As System.Windows.Forms.PictureBox
     Friend WithEvents TypeNameStyle As System.Windows.Forms.DataGridTextBoxColumn
     Friend WithEvents FileTypesTableStyle As System.Windows.Forms.DataGridTableStyle
@@ -44,7 +44,7 @@ Partial Public Class frmMain
     Friend WithEvents sfd As System.Windows.Forms.SaveFileDialog
     Friend WithEvents mnuFileOpen As System.Windows.Forms.MenuItem
     Friend WithEvents mnuMain As System.Windows.Forms.MainMenu
-    Friend WithEvents dgJobInfo_NumFolders As System.Windows.Forms.DataGridTextBoxColumn
+    Friend WithEvents dgJobFolders_NumFolders As System.Windows.Forms.DataGridTextBoxColumn
     Friend WithEvents mnuHelpAbout As System.Windows.Forms.MenuItem
     Friend WithEvents mnuHelp As System.Windows.Forms.MenuItem
     Friend WithEvents mnuFile As System.Windows.Forms.MenuItem
@@ -60,11 +60,11 @@ Partial Public Class frmMain
         Me.dgJobFolders_Path = New System.Windows.Forms.DataGridTextBoxColumn
         Me.dgJobFolders_TotalBytes = New System.Windows.Forms.DataGridTextBoxColumn
         Me.dgJobFolders_NumFiles = New System.Windows.Forms.DataGridTextBoxColumn
-        Me.dgJobInfo_NumFolders = New System.Windows.Forms.DataGridTextBoxColumn
-        Me.dgJobInfo_Scanned = New System.Windows.Forms.DataGridBoolColumn
+        Me.dgJobFolders_NumFolders = New System.Windows.Forms.DataGridTextBoxColumn
+        Me.dgJobFolders_Scanned = New System.Windows.Forms.DataGridBoolColumn
         Me.ContainedFilesTableStyle = New System.Windows.Forms.DataGridTableStyle
         Me.NameStyle = New System.Windows.Forms.DataGridTextBoxColumn
-        Me.ExtensionStyle_ = New System.Windows.Forms.DataGridTextBoxColumn
+        Me.ContainedFilesExtensionStyle = New System.Windows.Forms.DataGridTextBoxColumn
         Me.SizeStyle = New System.Windows.Forms.DataGridTextBoxColumn
         Me.SubFolderStyle = New System.Windows.Forms.DataGridTextBoxColumn
         Me.FileTypesTableStyle = New System.Windows.Forms.DataGridTableStyle
@@ -110,7 +110,7 @@ Partial Public Class frmMain
         Me.JobFoldersTableStyle.DataGrid = Me.dgJobFolders
         Me.JobFoldersTableStyle.GridColumnStyles.AddRange(New System.Windows.Forms.DataGridColumnStyle() _
                     {Me.dgJobFolders_Path, Me.dgJobFolders_TotalBytes, Me.dgJobFolders_NumFiles, _
-                     Me.dgJobInfo_NumFolders, Me.dgJobInfo_Scanned})
+                     Me.dgJobFolders_NumFolders, Me.dgJobFolders_Scanned})
         Me.JobFoldersTableStyle.MappingName = "JobFolders"
         Me.JobFoldersTableStyle.ReadOnly = True
         Me.dgJobFolders_Path.HeaderText = "Folder"
@@ -122,23 +122,23 @@ Partial Public Class frmMain
         Me.dgJobFolders_TotalBytes.Width = 100
         Me.dgJobFolders_NumFiles.HeaderText = "Files"
         Me.dgJobFolders_NumFiles.MappingName = "NumFiles"
-        Me.dgJobInfo_NumFolders.HeaderText = "Subfolders"
-        Me.dgJobInfo_NumFolders.MappingName = "NumFolders"
-        Me.dgJobInfo_Scanned.HeaderText = "Scanned"
-        Me.dgJobInfo_Scanned.MappingName = "Scanned"
+        Me.dgJobFolders_NumFolders.HeaderText = "Subfolders"
+        Me.dgJobFolders_NumFolders.MappingName = "NumFolders"
+        Me.dgJobFolders_Scanned.HeaderText = "Scanned"
+        Me.dgJobFolders_Scanned.MappingName = "Scanned"
         '
         'ContainedFilesTableStyle
         '
         Me.ContainedFilesTableStyle.DataGrid = Me.dgJobFolders
         Me.ContainedFilesTableStyle.GridColumnStyles.AddRange(New System.Windows.Forms.DataGridColumnStyle() _
-                    {Me.NameStyle, Me.ExtensionStyle_, Me.SizeStyle, Me.SubFolderStyle})
+                    {Me.NameStyle, Me.ContainedFilesExtensionStyle, Me.SizeStyle, Me.SubFolderStyle})
         Me.ContainedFilesTableStyle.MappingName = "ContainedFiles"
         Me.ContainedFilesTableStyle.ReadOnly = True
         Me.NameStyle.HeaderText = "Name"
         Me.NameStyle.MappingName = "Name"
         Me.NameStyle.Width = 200
-        Me.ExtensionStyle_.HeaderText = "Extension"
-        Me.ExtensionStyle_.MappingName = "Extension"
+        Me.ContainedFilesExtensionStyle.HeaderText = "Extension"
+        Me.ContainedFilesExtensionStyle.MappingName = "Extension"
         Me.SizeStyle.Format = "N0"
         Me.SizeStyle.HeaderText = "Size"
         Me.SizeStyle.MappingName = "Size"
