@@ -61,11 +61,10 @@ Public Class frmMain
                 If .ShowDialog = _
                    System.Windows.Forms.DialogResult.OK Then
                     If Directory.Exists(.Filename) Then
-                        Dim dr As JobInfo.JobFoldersRow
                         ' A new folder starts with zero counts and Scanned set to False, so
                         ' the next Start will pick it up; it hangs off the job row created at
                         ' load.
-                        dr = JobInfo1.JobFolders.AddJobFoldersRow(.Filename, 0, 0, 0, False, m_ThisJob)
+                        JobInfo1.JobFolders.AddJobFoldersRow(.Filename, 0, 0, 0, False, m_ThisJob)
                         Me.HandleEnabling()
                     Else
                         MessageBox.Show("No such directory as """ & .Filename & """.  Please select another.", _
@@ -117,12 +116,10 @@ Public Class frmMain
                         .StatusBar = sb
                         sb.Text = .Scan
                         Dim dtCompletion As DateTime = DateTime.Now
-                        Dim tsDelta As New TimeSpan
-                        tsDelta = dtCompletion.Subtract(dtStart)
-                        Dim StatusBar As StatusBar = sb
+                        Dim tsDelta As TimeSpan = dtCompletion.Subtract(dtStart)
                         ' Seconds are shown as minutes to two places, e.g. 90 seconds shows as
                         ' "1.50 minutes".
-                        StatusBar.Text &= " (in " & _
+                        sb.Text &= " (in " & _
                                             (tsDelta.TotalSeconds / 60).ToString("N2") & _
                                             " minutes)."
                     End With
